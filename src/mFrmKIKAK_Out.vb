@@ -143,6 +143,7 @@ Public Class mFrmKIKAK_OUT
                 MsgBox("データベースに接続できませんでした。強制終了いたします。")
                 Exit Sub
             End If
+            blnDBOpen = True
         Else
             '出荷・対仕入照合からの呼び出し
             gobjCommDB.mcnnMate = mcnnMate
@@ -165,6 +166,10 @@ Public Class mFrmKIKAK_OUT
         'INIファイルからDB情報取得
         gintIni会社 = gobjCommDB.Xml初期設定.Xml会社
         gintIni店舗 = gobjCommDB.Xml初期設定.Xml店舗
+        gintIniCSV_WRITE_Last = gobjCommDB.Xml初期設定.XmlCSV_WRITE_Last
+        gstrIniCSV_WRITE_PATH = gobjCommDB.Xml初期設定.XmlCSV_WRITE_PATH
+        gstrIniCSV_WRITE_PATHLast = gobjCommDB.Xml初期設定.XmlCSV_WRITE_PATHLast
+        gstrIniPDF_PATH = gobjCommDB.Xml初期設定.XmlPDF_PATH
         'コマンドライン受け取り
         If mlngInTanto = 0 Then
             glngIni担当者 = CInt(gobjCommDB.Xml初期設定.Xml担当者)    '概要
@@ -990,7 +995,7 @@ Public Class mFrmKIKAK_OUT
             dgvtxtCol = New System.Windows.Forms.DataGridViewTextBoxColumn()
             dgvtxtCol.Name = "NM"
             dgvtxtCol.DataPropertyName = "NM"
-            dgvtxtCol.HeaderText = gudtItemNM(4)
+            dgvtxtCol.HeaderText = gudtItemNM(6)
             dgvtxtCol.DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleLeft
             dgvtxtCol.SortMode = DataGridViewColumnSortMode.Automatic
             dgvtxtCol.HeaderText &= "*"
@@ -1595,8 +1600,8 @@ Public Class mFrmKIKAK_OUT
 
     Private Sub txtinPnl3_F_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtinPnl3_F.LostFocus
         Dim lngBumon As Integer = txtinPnl1_F.Text
-        Dim lngKIKAKCD As Integer = txtinPnl3_F.Text
-        Dim lngKIKAKMEIS As Integer = 0
+        Dim lngKIKAKCD As Integer = txtinPnl2_F.Text
+        Dim lngKIKAKMEIS As Integer = txtinPnl3_F.Text
         Dim strNM As String = Nothing
 
         fncKIKAKMEIS_GetNM(lngBumon, lngKIKAKCD, lngKIKAKMEIS, strNM)
@@ -1670,8 +1675,8 @@ Public Class mFrmKIKAK_OUT
 
     Private Sub txtinPnl3_T_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtinPnl3_T.LostFocus
         Dim lngBumon As Integer = txtinPnl1_T.Text
-        Dim lngKIKAKCD As Integer = txtinPnl3_T.Text
-        Dim lngKIKAKMEIS As Integer = 0
+        Dim lngKIKAKCD As Integer = txtinPnl2_T.Text
+        Dim lngKIKAKMEIS As Integer = txtinPnl3_T.Text
         Dim strNM As String = Nothing
         Dim lngFrom As Integer
         Dim lngTo As Integer

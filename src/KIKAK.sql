@@ -1,0 +1,34 @@
+-- アイテム企画マスタ出力処理が読む表（Oracle と SQLite のどちらでも通る DDL）。
+-- 企画明細（KIKAKMEIS）0 の行は企画の見出し行で、その NM が企画名。1 以上が企画明細の行。
+CREATE TABLE KIKAK (
+    KAISYA    INTEGER NOT NULL,
+    BUMON     INTEGER NOT NULL,
+    KIKAKCD   INTEGER NOT NULL,
+    KIKAKMEIS INTEGER NOT NULL,
+    NM        VARCHAR2(40),
+    PRIMARY KEY (KAISYA, BUMON, KIKAKCD, KIKAKMEIS)
+);
+
+CREATE TABLE BUMON (
+    KAISYA INTEGER NOT NULL,
+    CD     INTEGER NOT NULL,
+    NM     VARCHAR2(40),
+    PRIMARY KEY (KAISYA, CD)
+);
+
+-- メッセージ
+CREATE TABLE MSG (
+    MSGNO INTEGER PRIMARY KEY,
+    MSG   VARCHAR2(200)
+);
+
+-- 階層の見出し（2:部門 3:企画 4:企画明細）
+CREATE TABLE IDNM (
+    ID INTEGER PRIMARY KEY,
+    NM VARCHAR2(40)
+);
+
+INSERT INTO MSG VALUES (16, '範囲の指定が正しくありません。開始が終了より大きくなっています。');
+INSERT INTO IDNM VALUES (2, 'アイテム');
+INSERT INTO IDNM VALUES (3, '企画');
+INSERT INTO IDNM VALUES (4, '企画明細');
