@@ -194,8 +194,15 @@ Namespace DataDynamics.ActiveReports
             subPrint(Sections("PageHeader"), False)
         End Sub
 
+        ''' <summary>頁フッターの上端（明細はここまで）。</summary>
+        Private ReadOnly Property msngFooterTop As Single
+            Get
+                Return Document.msngPageHeight - msngMargin - Sections("PageFooter").Height
+            End Get
+        End Property
+
         Private Sub subEndPage()
-            msngY = Document.msngPageHeight - msngMargin - Sections("PageFooter").Height
+            msngY = msngFooterTop
             subPrint(Sections("PageFooter"), False)
         End Sub
 
@@ -206,7 +213,7 @@ Namespace DataDynamics.ActiveReports
                 If Fields.Contains(If(ctl.DataField, "")) Then ctl.Text = Convert.ToString(Fields(ctl.DataField).Value)
             Next
             sec.subFormat()
-            If blnBreak AndAlso msngY + sec.Height > Document.msngPageHeight - msngMargin - Sections("PageFooter").Height Then
+            If blnBreak AndAlso msngY + sec.Height > msngFooterTop Then
                 subEndPage()
                 subNewPage()
             End If
