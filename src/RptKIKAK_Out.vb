@@ -111,7 +111,6 @@ Public Class RptKIKAK_Out
         Fields.Add("KIKAKMEIS")
         Fields.Add("KIKAKMEISNM")
 
-        MsgBox(CInt(mFrmKIKAK_OUT.txtinPnl1_F.Text))
         mintPage = 0
         mintGyo = 0
         mbln1LinePrint = True
@@ -125,16 +124,15 @@ Public Class RptKIKAK_Out
         ' around the date parts.
         Fields("DATE").Value = Format(Now(), "印字日時 : yyyy年MM月dd日 HH:mm:ss")
 
-        ' CInt throws on empty or non-numeric text. "#0" drops leading zeros, e.g. "007" prints as
-        ' "7".
-        Fields("BUMON_S").Value = Format(CInt(mFrmKIKAK_OUT.txtinPnl1_F.Text), "#0")
-        Fields("BUMON_E").Value = Format(CInt(mFrmKIKAK_OUT.txtinPnl1_T.Text), "#0")
+        ' Val reads an empty box as 0. "#0" drops leading zeros, e.g. "007" prints as "7".
+        Fields("BUMON_S").Value = Format(Val(mFrmKIKAK_OUT.txtinPnl1_F.Text), "#0")
+        Fields("BUMON_E").Value = Format(Val(mFrmKIKAK_OUT.txtinPnl1_T.Text), "#0")
 
-        Fields("KIKAKCD_S").Value = Format(CInt(mFrmKIKAK_OUT.txtinPnl2_F.Text), "#0")
-        Fields("KIKAKCD_E").Value = Format(CInt(mFrmKIKAK_OUT.txtinPnl2_T.Text), "#0")
+        Fields("KIKAKCD_S").Value = Format(Val(mFrmKIKAK_OUT.txtinPnl2_F.Text), "#0")
+        Fields("KIKAKCD_E").Value = Format(Val(mFrmKIKAK_OUT.txtinPnl2_T.Text), "#0")
 
-        Fields("KIKAKMEIS_S").Value = Format(CInt(mFrmKIKAK_OUT.txtinPnl3_F.Text), "#0")
-        Fields("KIKAKMEIS_E").Value = Format(CInt(mFrmKIKAK_OUT.txtinPnl3_T.Text), "#0")
+        Fields("KIKAKMEIS_S").Value = Format(Val(mFrmKIKAK_OUT.txtinPnl3_F.Text), "#0")
+        Fields("KIKAKMEIS_E").Value = Format(Val(mFrmKIKAK_OUT.txtinPnl3_T.Text), "#0")
         ' Sets the progress maximum to the row count that FetchData counts toward.
         gcntFP.mcntFPintPbar(0) = mintDitailMax
         ' Hidden, so the report footer controls never print.

@@ -133,7 +133,7 @@ Public Class mFrmKIKAK_OUT
         '共通初期処理
         If gobjCommDB.pfc共通開始(Nothing) = False Then
             MsgBox("プログラム開始できませんでした。強制終了いたします。")
-            Exit Sub
+            End
         End If
 
         'ＤＢオープン
@@ -141,7 +141,7 @@ Public Class mFrmKIKAK_OUT
             '通常起動
             If gobjCommDB.pfcDBOpen() = False Then
                 MsgBox("データベースに接続できませんでした。強制終了いたします。")
-                Exit Sub
+                End
             End If
             blnDBOpen = True
         Else
@@ -496,6 +496,7 @@ Public Class mFrmKIKAK_OUT
             Exit Sub
         End If
 
+        Call subChangeState(0)
         NnsTxtSearch.Focus()
 
     End Sub
@@ -593,9 +594,14 @@ Public Class mFrmKIKAK_OUT
         If txtinPnl2_F.Text = "" Then
             txtinPnl2_F.Text = "0"
         End If
+        If txtinPnl1_F.Text = "" Then txtinPnl1_F.Text = "0"
+        If txtinPnl1_T.Text = "" Then txtinPnl1_T.Text = "9999"
+        If txtinPnl2_T.Text = "" Then txtinPnl2_T.Text = "999"
+        If txtinPnl3_F.Text = "" Then txtinPnl3_F.Text = "0"
+        If txtinPnl3_T.Text = "" Then txtinPnl3_T.Text = "999"
         ' Text is converted to Integer here, so each range box must hold a number when a search
-        ' runs. Only an empty plan From is defaulted to 0 above; other empty or non-numeric text
-        ' throws InvalidCastException.
+        ' runs. An empty box is given its panel's start value above; non-numeric text throws
+        ' InvalidCastException.
         mintBUMON_F = txtinPnl1_F.Text
         mintBUMON_T = txtinPnl1_T.Text
         mintKIKAKCD_F = txtinPnl2_F.Text
@@ -1172,11 +1178,13 @@ Public Class mFrmKIKAK_OUT
             CntFP.cntsubFP_Disp(6)
 
             strCSVRec = ""
-            ' Values are joined with commas as they stand, with no quoting. A name that holds a
-            ' comma or line break therefore spills into extra fields or lines. Each row also ends
-            ' with a trailing comma, as the caption row does.
+            ' Values are joined with commas. A value that holds a comma, double quote or line break
+            ' is put in double quotes with its quotes doubled, so it stays one field. Each row also
+            ' ends with a trailing comma, as the caption row does.
             For intRowCnt = 0 To intColCnt - 1
-                strCSVRec = strCSVRec & Row(intRowCnt).ToString & ","
+                Dim strVal As String = Row(intRowCnt).ToString
+                If strVal.IndexOfAny({","c, """"c, ChrW(13), ChrW(10)}) >= 0 Then strVal = """" & strVal.Replace("""", """""") & """"
+                strCSVRec = strCSVRec & strVal & ","
             Next
 
             ' Stops at the first row that fails to write, so the file may hold only part of the
@@ -1257,11 +1265,12 @@ Public Class mFrmKIKAK_OUT
     End Sub
 
     ''' <summary>
-    ''' Runs on LostFocus despite its name. CInt expects a number in the box; empty or non-numeric
-    ''' text throws.
+    ''' Runs on LostFocus despite its name. An empty box gets its panel's start value (0 for From,
+    ''' the top of the range for To); CInt expects a number, so non-numeric text throws.
     ''' </summary>
     Private Sub txtinPnl1_F_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtinPnl1_F.LostFocus
         Dim strNM As String = Nothing
+        If txtinPnl1_F.Text = "" Then txtinPnl1_F.Text = "0"
 
         ' The name comes back through the ByRef argument. The Boolean result is never set.
         fncBUMON_GetNM(CInt(txtinPnl1_F.Text), strNM)
@@ -1341,6 +1350,7 @@ Public Class mFrmKIKAK_OUT
         Dim strNM As String = Nothing
         Dim lngFrom As Integer
         Dim lngTo As Integer
+        If txtinPnl1_T.Text = "" Then txtinPnl1_T.Text = "9999"
         fncBUMON_GetNM(CInt(txtinPnl1_T.Text), strNM)
         txtinPnl1_T.Text = Format(CInt(txtinPnl1_T.Text), "####0")
         lblinPnl1_T.Text = strNM
@@ -1432,6 +1442,7 @@ Public Class mFrmKIKAK_OUT
 
 
     Private Sub txtinPnl2_F_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtinPnl2_F.LostFocus
+        If txtinPnl2_F.Text = "" Then txtinPnl2_F.Text = "0"
         Dim lngBumon As Integer = txtinPnl1_F.Text
         Dim lngKIKAKCD As Integer = txtinPnl2_F.Text
         Dim lngKIKAKMEIS As Integer = 0
@@ -1505,6 +1516,7 @@ Public Class mFrmKIKAK_OUT
     End Sub
 
     Private Sub txtinPnl2_T_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtinPnl2_T.LostFocus
+        If txtinPnl2_T.Text = "" Then txtinPnl2_T.Text = "999"
         Dim lngBumon As Integer = txtinPnl1_T.Text
         Dim lngKIKAKCD As Integer = txtinPnl2_T.Text
         Dim lngKIKAKMEIS As Integer = 0
@@ -1543,11 +1555,11 @@ Public Class mFrmKIKAK_OUT
 #End Region
 
     ''' <summary>
-    ''' Same cascade one level down: equal From and To plans lock panel 2 and load the detail list
-    ''' for that department and plan.
+    ''' Same cascade one level down: equal From and To plans, within one department, lock panel 2 and
+    ''' load the detail list for that department and plan.
     ''' </summary>
     Private Sub subCobinf2()
-        If txtinPnl2_F.Text = txtinPnl2_T.Text Then
+        If txtinPnl1_F.Text = txtinPnl1_T.Text AndAlso txtinPnl2_F.Text = txtinPnl2_T.Text Then
             cboinPnl3_F.Visible = True
             cboinPnl3_T.Visible = True
             cboinPnl2_F.Enabled = False
@@ -1599,6 +1611,7 @@ Public Class mFrmKIKAK_OUT
     End Sub
 
     Private Sub txtinPnl3_F_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtinPnl3_F.LostFocus
+        If txtinPnl3_F.Text = "" Then txtinPnl3_F.Text = "0"
         Dim lngBumon As Integer = txtinPnl1_F.Text
         Dim lngKIKAKCD As Integer = txtinPnl2_F.Text
         Dim lngKIKAKMEIS As Integer = txtinPnl3_F.Text
@@ -1674,6 +1687,7 @@ Public Class mFrmKIKAK_OUT
     End Sub
 
     Private Sub txtinPnl3_T_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtinPnl3_T.LostFocus
+        If txtinPnl3_T.Text = "" Then txtinPnl3_T.Text = "999"
         Dim lngBumon As Integer = txtinPnl1_T.Text
         Dim lngKIKAKCD As Integer = txtinPnl2_T.Text
         Dim lngKIKAKMEIS As Integer = txtinPnl3_T.Text

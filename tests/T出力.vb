@@ -8,7 +8,7 @@ Public Class T出力
         subRun(Sub(frm)
                    mintPreviewPages = 0
                    subKey(frm, 5)
-                   Assert.Equal("0", mlstMsg.Single)
+                   Assert.Empty(mlstMsg)
                    Assert.Equal(2, mintPreviewPages)
                End Sub)
     End Sub

@@ -27,7 +27,7 @@ Public Class T起動と検索
                    Assert.Equal({mstrALL(2), mstrALL(3), mstrALL(4), mstrALL(6)}, fncRows(frm))
 
                    frm.txtinPnl2_F.Text = "0"
-                   frm.txtinPnl3_T.Text = "999"
+                   frm.txtinPnl3_T.Text = ""
                    frm.NnsTxtSearch.Text = "1"
                    subKey(frm, 11)
                    Assert.Equal({mstrALL(0), mstrALL(2), mstrALL(3), mstrALL(4), mstrALL(5)}, fncRows(frm))
@@ -68,6 +68,8 @@ Public Class T起動と検索
     <Fact> Public Sub 範囲の箱は名前を出し逆順を警告し同じ値で次の一覧を開く()
         subDBMake()
         subRun(Sub(frm)
+                   subEnter(frm.txtinPnl1_T, "")
+                   Assert.Equal("9999", frm.txtinPnl1_T.Text)
                    subEnter(frm.txtinPnl1_F, "10")
                    subEnter(frm.txtinPnl1_T, "10")
                    Assert.Equal({"婦人服", "婦人服"}, {frm.lblinPnl1_F.Text, frm.lblinPnl1_T.Text})

@@ -43,12 +43,14 @@ Friend Module modTestHelper
         End Using
     End Sub
 
-    ''' <summary>Main で画面を動かし、表示の後に subTest を呼んで閉じる。subTest の例外はここから投げ直す。</summary>
+    ''' <summary>Main で画面を動かし、表示の後に subTest を呼んで閉じる。subTest とイベントの処理の例外はここから投げ直す。</summary>
     Friend Sub subRun(ByVal subTest As Action(Of mFrmKIKAK_OUT), Optional ByVal subBefore As Action(Of mFrmKIKAK_OUT) = Nothing)
         mlstMsg.Clear()
         Dim frm As mFrmKIKAK_OUT = Global.frmKIKAK_Out.My.MyProject.Forms.mFrmKIKAK_OUT
         If subBefore IsNot Nothing Then subBefore(frm)
         Dim exTest As Exception = Nothing
+        Dim hdlThread As Threading.ThreadExceptionEventHandler = Sub(s, e) exTest = If(exTest, e.Exception)    'Windows Forms が受け止めたイベントの例外
+        AddHandler Application.ThreadException, hdlThread
         AddHandler frm.Shown,
             Sub()
                 frm.BeginInvoke(New MethodInvoker(
@@ -66,6 +68,7 @@ Friend Module modTestHelper
             tmr.Start()
             mFrmKIKAK_OUT.Main()
         End Using
+        RemoveHandler Application.ThreadException, hdlThread
         If exTest IsNot Nothing Then ExceptionDispatchInfo.Capture(exTest).Throw()
     End Sub
 
