@@ -58,7 +58,7 @@ Friend Module modTestHelper
                         Try
                             subTest(frm)
                         Catch ex As Exception
-                            exTest = ex
+                            exTest = If(exTest, ex)
                         End Try
                         If Not frm.IsDisposed Then frm.Close()
                     End Sub))
