@@ -141,7 +141,7 @@ Public Class RptKIKAK_Out
     End Sub
 
 
-    Private Sub Rpt_Out2_FetchData(ByVal sender As Object, ByVal eArgs As DataDynamics.ActiveReports.ActiveReport.FetchEventArgs) Handles Me.FetchData
+    Private Sub rptKIKAK_Out_FetchData(ByVal sender As Object, ByVal eArgs As DataDynamics.ActiveReports.ActiveReport.FetchEventArgs) Handles Me.FetchData
 
         Dim intMAXROW As Integer = gDBTable.Columns.Count
 

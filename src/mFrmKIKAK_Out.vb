@@ -713,7 +713,7 @@ Public Class mFrmKIKAK_OUT
         Call pnlCd_Kana_Ctrl()
         NnsTxtSearch.Focus()
     End Sub
-    Private Sub rdbKana_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles rdbNm.CheckedChanged
+    Private Sub rdbNm_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles rdbNm.CheckedChanged
         Call pnlCd_Kana_Ctrl()
         NnsTxtSearch.Focus()
     End Sub
@@ -1028,7 +1028,7 @@ Public Class mFrmKIKAK_OUT
     Private Sub cmdSelect_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
         subOutData_Set()
     End Sub
-    Private Sub dgvSIRKRT_CellContentClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles dgvBody.CellContentClick
+    Private Sub dgvBody_CellContentClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles dgvBody.CellContentClick
         ' A click on the first column's content selects the row as well.
         If e.ColumnIndex = 0 Then
             subOutData_Set()
@@ -1255,7 +1255,7 @@ Public Class mFrmKIKAK_OUT
     End Sub
 
 
-    Private Sub cboinPnl1_F_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cboinPnl1_F.SelectionChangeCommitted
+    Private Sub cboinPnl1_F_SelectionChangeCommitted(ByVal sender As Object, ByVal e As System.EventArgs) Handles cboinPnl1_F.SelectionChangeCommitted
         ' SelectedIndex is used as a row index into gdtbBUMON. This relies on the combo being
         ' bound to that same table, so item n is row n.
         Dim dr As DataRow = gdtbBUMON.Rows(cboinPnl1_F.SelectedIndex)
@@ -1265,10 +1265,10 @@ Public Class mFrmKIKAK_OUT
     End Sub
 
     ''' <summary>
-    ''' Runs on LostFocus despite its name. An empty box gets its panel's start value (0 for From,
-    ''' the top of the range for To); CInt expects a number, so non-numeric text throws.
+    ''' An empty box gets its panel's start value (0 for From, the top of the range for To); CInt
+    ''' expects a number, so non-numeric text throws.
     ''' </summary>
-    Private Sub txtinPnl1_F_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtinPnl1_F.LostFocus
+    Private Sub txtinPnl1_F_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtinPnl1_F.LostFocus
         Dim strNM As String = Nothing
         If txtinPnl1_F.Text = "" Then txtinPnl1_F.Text = "0"
 
@@ -1311,7 +1311,7 @@ Public Class mFrmKIKAK_OUT
         Me.SelectNextControl(txtinPnl1_F, True, True, True, True)
 
     End Sub
-    Private Sub cboinPnl1_T_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cboinPnl1_T.SelectionChangeCommitted
+    Private Sub cboinPnl1_T_SelectionChangeCommitted(ByVal sender As Object, ByVal e As System.EventArgs) Handles cboinPnl1_T.SelectionChangeCommitted
         Dim dr As DataRow = gdtbBUMON.Rows(cboinPnl1_T.SelectedIndex)
         txtinPnl1_T.Text = Format(CLng(dr("CD")), "####0")
         lblinPnl1_T.Text = dr("NM").ToString
@@ -1346,7 +1346,7 @@ Public Class mFrmKIKAK_OUT
         subCobinf()
 
     End Sub
-    Private Sub txtinPnl1_T_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtinPnl1_T.LostFocus
+    Private Sub txtinPnl1_T_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtinPnl1_T.LostFocus
         Dim strNM As String = Nothing
         Dim lngFrom As Integer
         Dim lngTo As Integer
@@ -1433,7 +1433,7 @@ Public Class mFrmKIKAK_OUT
     End Sub
 
 
-    Private Sub cboinPnl2_F_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cboinPnl2_F.SelectionChangeCommitted
+    Private Sub cboinPnl2_F_SelectionChangeCommitted(ByVal sender As Object, ByVal e As System.EventArgs) Handles cboinPnl2_F.SelectionChangeCommitted
         Dim dr As DataRow = gdtbKIKAKCD.Rows(cboinPnl2_F.SelectedIndex)
         txtinPnl2_F.Text = Format(CLng(dr("KIKAKCD")), "###0")
         lblinPnl2_F.Text = dr("NM").ToString
@@ -1441,7 +1441,7 @@ Public Class mFrmKIKAK_OUT
     End Sub
 
 
-    Private Sub txtinPnl2_F_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtinPnl2_F.LostFocus
+    Private Sub txtinPnl2_F_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtinPnl2_F.LostFocus
         If txtinPnl2_F.Text = "" Then txtinPnl2_F.Text = "0"
         Dim lngBumon As Integer = txtinPnl1_F.Text
         Dim lngKIKAKCD As Integer = txtinPnl2_F.Text
@@ -1480,7 +1480,7 @@ Public Class mFrmKIKAK_OUT
 
     End Sub
 
-    Private Sub cboinPnl2_T_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cboinPnl2_T.SelectionChangeCommitted
+    Private Sub cboinPnl2_T_SelectionChangeCommitted(ByVal sender As Object, ByVal e As System.EventArgs) Handles cboinPnl2_T.SelectionChangeCommitted
         Dim dr As DataRow = gdtbKIKAKCD.Rows(cboinPnl2_T.SelectedIndex)
         txtinPnl2_T.Text = Format(CLng(dr("KIKAKCD")), "###0")
         lblinPnl2_T.Text = dr("NM").ToString
@@ -1515,7 +1515,7 @@ Public Class mFrmKIKAK_OUT
 
     End Sub
 
-    Private Sub txtinPnl2_T_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtinPnl2_T.LostFocus
+    Private Sub txtinPnl2_T_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtinPnl2_T.LostFocus
         If txtinPnl2_T.Text = "" Then txtinPnl2_T.Text = "999"
         Dim lngBumon As Integer = txtinPnl1_T.Text
         Dim lngKIKAKCD As Integer = txtinPnl2_T.Text
@@ -1603,14 +1603,14 @@ Public Class mFrmKIKAK_OUT
         cboinPnl3_T.DisplayMember = "MEISNM"
     End Sub
 
-    Private Sub cboinPnl3_F_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cboinPnl3_F.SelectionChangeCommitted
+    Private Sub cboinPnl3_F_SelectionChangeCommitted(ByVal sender As Object, ByVal e As System.EventArgs) Handles cboinPnl3_F.SelectionChangeCommitted
         Dim dr As DataRow = gdtbKIKAKMEIS.Rows(cboinPnl3_F.SelectedIndex)
         txtinPnl3_F.Text = Format(CLng(dr("KIKAKMEIS")), "###0")
         lblinPnl3_F.Text = dr("NM").ToString
         txtinPnl3_T.Focus()
     End Sub
 
-    Private Sub txtinPnl3_F_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtinPnl3_F.LostFocus
+    Private Sub txtinPnl3_F_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtinPnl3_F.LostFocus
         If txtinPnl3_F.Text = "" Then txtinPnl3_F.Text = "0"
         Dim lngBumon As Integer = txtinPnl1_F.Text
         Dim lngKIKAKCD As Integer = txtinPnl2_F.Text
@@ -1649,7 +1649,7 @@ Public Class mFrmKIKAK_OUT
 
     End Sub
 
-    Private Sub cboinPnl3_T_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cboinPnl3_T.SelectionChangeCommitted
+    Private Sub cboinPnl3_T_SelectionChangeCommitted(ByVal sender As Object, ByVal e As System.EventArgs) Handles cboinPnl3_T.SelectionChangeCommitted
         Dim dr As DataRow = gdtbKIKAKMEIS.Rows(cboinPnl3_T.SelectedIndex)
         txtinPnl3_T.Text = Format(CLng(dr("KIKAKMEIS")), "###0")
         lblinPnl3_T.Text = dr("NM").ToString
@@ -1686,7 +1686,7 @@ Public Class mFrmKIKAK_OUT
 
     End Sub
 
-    Private Sub txtinPnl3_T_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtinPnl3_T.LostFocus
+    Private Sub txtinPnl3_T_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtinPnl3_T.LostFocus
         If txtinPnl3_T.Text = "" Then txtinPnl3_T.Text = "999"
         Dim lngBumon As Integer = txtinPnl1_T.Text
         Dim lngKIKAKCD As Integer = txtinPnl2_T.Text
