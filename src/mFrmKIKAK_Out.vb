@@ -770,17 +770,16 @@ Public Class mFrmKIKAK_OUT
             End If
         End If
 
-        ' Fkey 5 to 8 are F印刷, F即印刷, FＰＤＦ and FＣＳＶ.
         If mbln有効(0) = False Then
-            Fkey(5) = True
-            Fkey(6) = True
-            Fkey(7) = True
-            Fkey(8) = True
+            Fkey(F印刷) = True
+            Fkey(F即印刷) = True
+            Fkey(FＰＤＦ) = True
+            Fkey(FＣＳＶ) = True
         Else
-            Fkey(5) = False
-            Fkey(6) = False
-            Fkey(7) = False
-            Fkey(8) = False
+            Fkey(F印刷) = False
+            Fkey(F即印刷) = False
+            Fkey(FＰＤＦ) = False
+            Fkey(FＣＳＶ) = False
         End If
         ' ファンクションキー設定
         Call subFkey_Function()
