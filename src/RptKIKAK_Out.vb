@@ -86,9 +86,6 @@ Public Class RptKIKAK_Out
 
     Private Sub rptKIKAK_Out_DataInitialize(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.DataInitialize
 
-        ' This local hides the field i, so the shading counter is not touched here.
-        Dim i As Integer = 0
-
         '見出し
         txtHead.Text = gstrTXT_head
         'コントロールバリューアレイを作る。
@@ -142,8 +139,6 @@ Public Class RptKIKAK_Out
 
 
     Private Sub rptKIKAK_Out_FetchData(ByVal sender As Object, ByVal eArgs As DataDynamics.ActiveReports.ActiveReport.FetchEventArgs) Handles Me.FetchData
-
-        Dim intMAXROW As Integer = gDBTable.Columns.Count
 
 
         ' mintI is the next row index. The report ends once it passes the last row, so an empty

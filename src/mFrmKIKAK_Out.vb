@@ -203,13 +203,11 @@ Public Class mFrmKIKAK_OUT
 
         Call subSetitemNM()
 
-        Dim i As Integer = 0
-
         ' 0 is the initial state: plan and detail lists are not loaded and their combos stay
         ' hidden.
-        Call subパネル設定1(i)
-        Call subパネル設定2(i)
-        Call subパネル設定3(i)
+        Call subパネル設定1(0)
+        Call subパネル設定2(0)
+        Call subパネル設定3(0)
 
         cmdSearch.Visible = False
 
@@ -409,7 +407,6 @@ Public Class mFrmKIKAK_OUT
     End Sub
 
     Private Sub mfrm_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
-        Dim intResult As Integer
         ' ***** ファンクションキー制御 *****
         CntFP.mcntFP_Init()
         With CntFP
@@ -560,8 +557,7 @@ Public Class mFrmKIKAK_OUT
             CntFP.mcntFPstrMsg = "ＰＤＦ書出し中です。"
             CntFP.cntsubFP_Disp(5)
             ' The report form is opened only when a PDF file was chosen (status 0).
-            Dim Ret As Integer = subPDFFile_Out()
-            If Ret = 0 Then
+            If subPDFFile_Out() = 0 Then
                 gintPrintType = 3
                 mFrmRptPrint.ShowDialog()
                 mFrmRptPrint = Nothing
@@ -798,10 +794,9 @@ Public Class mFrmKIKAK_OUT
         NnsTxtSearch.Text = ""
 
         Fkey(F選択) = False
-        Dim li As Integer = 0
-        Call subパネル設定1(li)
-        Call subパネル設定2(li)
-        Call subパネル設定3(li)
+        Call subパネル設定1(0)
+        Call subパネル設定2(0)
+        Call subパネル設定3(0)
         NnsTxtSearch.Focus()
 
         subFkey_Function()
@@ -875,7 +870,7 @@ Public Class mFrmKIKAK_OUT
             If mintInMode = 0 Then
                 Fkey(F選択) = True
             End If
-            decCnt = CDec(gDBTable.Rows.Count)
+            decCnt = gDBTable.Rows.Count
             If gDBTable.Rows.Count = 0 Then
                 Fkey(F選択) = False
                 MsgBox("対象データは見つかりませんでした")
@@ -912,7 +907,6 @@ Public Class mFrmKIKAK_OUT
         Dim i As Integer
         Dim intCnt As Integer
         Dim dgvtxtCol As New DataGridViewTextBoxColumn
-        Dim dgvbtnCol As New DataGridViewButtonColumn
 
         ' Captions are fetched from gobjKIKAK only while none are loaded, once per form.
         If mudtItemNM(2) = Nothing Then
@@ -1078,7 +1072,6 @@ Public Class mFrmKIKAK_OUT
         gobjCommDB.mstrCSV_Write_Filter_Chk = ".CSV"
         gobjCommDB.pfcCSV_Write_Main()
 
-        Dim strFile_Name As String = gobjCommDB.mstrCSV_Write_File_Name
         Dim intStatus As Integer = gobjCommDB.mintCSV_Write_Status
 
         ' Status from the save dialog: 0 means a file was chosen, 1 means the user cancelled, 2
@@ -1157,7 +1150,6 @@ Public Class mFrmKIKAK_OUT
 
         Dim intColCnt As Integer                       '列数=項目数
         Dim i As Integer                            'LOOPカウント
-        Dim intRowCnt As Integer
         Dim strCSVRec As String
 
         intColCnt = gDBTable.Columns.Count
@@ -1180,8 +1172,8 @@ Public Class mFrmKIKAK_OUT
             ' Values are joined with commas. A value that holds a comma, double quote or line break
             ' is put in double quotes with its quotes doubled, so it stays one field. Each row also
             ' ends with a trailing comma, as the caption row does.
-            For intRowCnt = 0 To intColCnt - 1
-                Dim strVal As String = Row(intRowCnt).ToString
+            For i = 0 To intColCnt - 1
+                Dim strVal As String = Row(i).ToString
                 If strVal.IndexOfAny({","c, """"c, ChrW(13), ChrW(10)}) >= 0 Then strVal = """" & strVal.Replace("""", """""") & """"
                 strCSVRec = strCSVRec & strVal & ","
             Next
@@ -1210,7 +1202,6 @@ Public Class mFrmKIKAK_OUT
         gobjCommDB.mstrCSV_Write_Filter = "PDFファイル(*.pdf)|*.PDF"
         gobjCommDB.mstrCSV_Write_Filter_Chk = ".PDF"
         gobjCommDB.pfcCSV_Write_Main()
-        Dim strFile_Name As String = gobjCommDB.mstrCSV_Write_File_Name
         Dim intStatus As Integer
         intStatus = gobjCommDB.mintCSV_Write_Status
 
@@ -1229,8 +1220,6 @@ Public Class mFrmKIKAK_OUT
     End Function
 #Region "部門名"
     Private Sub subGetBUMONNM()
-        Dim strNM As String = ""
-        Dim intBUMON As Integer
         Dim dc(0) As DataColumn
         ' The key and caption columns are added only on first use, because the table is shared and
         ' refilled on later calls.
@@ -1394,8 +1383,7 @@ Public Class mFrmKIKAK_OUT
             cboinPnl1_T.Enabled = False
             txtinPnl1_F.Enabled = False
             txtinPnl1_T.Enabled = False
-            Dim k As Integer = 1
-            Call subパネル設定2(k)
+            Call subパネル設定2(1)
         Else
             cboinPnl2_F.Visible = False
             cboinPnl2_T.Visible = False
@@ -1405,8 +1393,6 @@ Public Class mFrmKIKAK_OUT
 
 #Region "企画"
     Private Sub subGetKIKAKNM()
-        Dim strNM As String = ""
-        Dim intKIKAKCD As Integer
         Dim dc(0) As DataColumn
         If gdtbKIKAKCD.Columns.Count = 0 Then
             dc(0) = gdtbKIKAKCD.Columns.Add("KIKAKCD", System.Type.GetType("System.Int32"))
@@ -1565,8 +1551,7 @@ Public Class mFrmKIKAK_OUT
             cboinPnl2_T.Enabled = False
             txtinPnl2_F.Enabled = False
             txtinPnl2_T.Enabled = False
-            Dim l As Integer = 1
-            Call subパネル設定3(l)
+            Call subパネル設定3(1)
         Else
             cboinPnl3_F.Visible = False
             cboinPnl3_T.Visible = False
@@ -1576,8 +1561,6 @@ Public Class mFrmKIKAK_OUT
 
 #Region "企画明細"
     Private Sub subGetKIKAKMEISNM()
-        Dim strNM As String = ""
-        Dim intKIKAKCD As Integer
         Dim dc(0) As DataColumn
         If gdtbKIKAKMEIS.Columns.Count = 0 Then
             dc(0) = gdtbKIKAKMEIS.Columns.Add("KIKAKMEIS", System.Type.GetType("System.Int32"))
