@@ -557,7 +557,7 @@ Public Class mFrmKIKAK_OUT
             CntFP.mcntFPstrMsg = "ＰＤＦ書出し中です。"
             CntFP.cntsubFP_Disp(5)
             ' The report form is opened only when a PDF file was chosen (status 0).
-            If subPDFFile_Out() = 0 Then
+            If fncPDFFile_Out() = 0 Then
                 gintPrintType = 3
                 mFrmRptPrint.ShowDialog()
                 mFrmRptPrint = Nothing
@@ -1194,7 +1194,7 @@ Public Class mFrmKIKAK_OUT
     '
     ' 戻値：int
     ' *******************************************
-    Private Function subPDFFile_Out() As Integer
+    Private Function fncPDFFile_Out() As Integer
 
         gobjCommDB.mstrCSV_Write_Title = "アイテム企画マスターＰＤＦ書出し"
         gobjCommDB.mstrCSV_Write_Path = gstrIniPDF_PATH
